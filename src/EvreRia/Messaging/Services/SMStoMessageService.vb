@@ -20,9 +20,9 @@ Public Class SMStoMessageService
         request As SingleMessageRequest
     ) As Task(Of String)
 
-        ' Compose url
+        ' Compose url, on the SMS_GATEWAY_URL setting when it is set
         Dim url As String = String.Format(
-            "https://secure.evreria.com/api/v2/{0}",
+            If(Environment.GetEnvironmentVariable("SMS_GATEWAY_URL"), "https://secure.evreria.com/api/v2") & "/{0}",
             "send_single_message"
         )
 
@@ -35,8 +35,8 @@ Public Class SMStoMessageService
         ' Add api key to the header
         restRequest.AddHeader("api-key", apiKey)
 
-        ' Add the post body
-        restRequest.AddJsonBody(request)
+        ' Add the post body, serialized by Newtonsoft so that the JsonProperty names hold
+        restRequest.AddJsonBody(JsonConvert.SerializeObject(request))
 
         ' Send the request and Wait for response
         Dim response = Await client.PostAsync(restRequest)

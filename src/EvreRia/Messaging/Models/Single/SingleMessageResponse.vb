@@ -6,13 +6,13 @@ Namespace EvreRia.Messaging.Models.Single
 Public Class SingleMessageResponse
 
     <JsonProperty("message")>
-    Public ReadOnly Property Message As String
+    Public Property Message As String
 
     <JsonProperty("success")>
-    Public ReadOnly Property Success As Boolean
+    Public Property Success As Boolean
 
     <JsonProperty("message_id")>
-    Public ReadOnly Property MessageId As String
+    Public Property MessageId As String
 
 End Class
 End Namespace
