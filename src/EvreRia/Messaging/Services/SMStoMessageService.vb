@@ -27,7 +27,7 @@ Public Class SMStoMessageService
         )
 
         ' Create client
-        Dim client = New RestClient(url)
+        Using client = New RestClient(url)
 
         ' Create request
         Dim restRequest = New RestRequest()
@@ -43,6 +43,7 @@ Public Class SMStoMessageService
 
         ' Return response as string
         Return response.Content
+        End Using
 
     End Function
 
