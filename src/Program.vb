@@ -19,7 +19,7 @@ Module Program
 
         ' create the message request
         Dim singleMessageRequest = New SingleMessageRequest() With {
-            .Message = $"Testing SMStoMessage for my vb projects.",
+            .Message = "Testing SMStoMessage for my vb projects.",
                 .[To] = "+15550100000", 'example: recipient number in international format
                 .SenderId = "15550100001", 'example: sender number with or without a leading +
                 .CallbackUrl = "https://www.example.com/webhook" 'example: Your custom webhook callback url

@@ -3,7 +3,6 @@
 ' returned as raw text rather than as a parsed response object.
 Imports System.Net.Http.Headers
 Imports Newtonsoft.Json
-Imports EvreRia.EvreRia.Messaging.Models
 Imports EvreRia.EvreRia.Messaging.Models.[Single]
 Imports RestClient = RestSharp.RestClient
 Imports RestRequest = RestSharp.RestRequest
